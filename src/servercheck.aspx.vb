@@ -47,16 +47,16 @@ Public Class servercheck_aspx
         End Get
     End Property
 
-    Private Function __BuildControl__control3() As HtmlTitle
+    Private Function __BuildControlTitle() As HtmlTitle
         Dim title As New HtmlTitle()
         Dim parser As IParserAccessor = title
         parser.AddParsedSubObject(New LiteralControl("Server Check Page"))
         Return title
     End Function
 
-    Private Function __BuildControl__control2() As HtmlHead
+    Private Function __BuildControlHead() As HtmlHead
         Dim head As New HtmlHead("head")
-        Dim title As HtmlTitle = __BuildControl__control3()
+        Dim title As HtmlTitle = __BuildControlTitle()
         Dim parser As IParserAccessor = head
         parser.AddParsedSubObject(title)
         Return head
@@ -66,7 +66,7 @@ Public Class servercheck_aspx
         Me.InitializeCulture()
         Dim parser As IParserAccessor = __ctrl
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & "<html>" & vbCrLf))
-        Dim head As HtmlHead = __BuildControl__control2()
+        Dim head As HtmlHead = __BuildControlHead()
         parser.AddParsedSubObject(head)
         ' The body is a literal with no controls or resource text. Any response without "OK."
         ' means the request failed before rendering.

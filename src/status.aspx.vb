@@ -57,16 +57,16 @@ Public Class status_aspx
         End Get
     End Property
 
-    Private Function __BuildControl__control3() As HtmlTitle
+    Private Function __BuildControlTitle() As HtmlTitle
         Dim title As New HtmlTitle()
         Dim parser As IParserAccessor = title
         parser.AddParsedSubObject(New LiteralControl("StrataFrame Enterprise Server Status"))
         Return title
     End Function
 
-    Private Function __BuildControl__control2() As HtmlHead
+    Private Function __BuildControlHead() As HtmlHead
         Dim head As New HtmlHead("head")
-        Dim title As HtmlTitle = __BuildControl__control3()
+        Dim title As HtmlTitle = __BuildControlTitle()
         Dim parser As IParserAccessor = head
         parser.AddParsedSubObject(title)
         ' Characters 0 to 1093 of the string resource (length 1094) follow the title inside the
@@ -353,7 +353,7 @@ Public Class status_aspx
         Me.InitializeCulture()
         Dim parser As IParserAccessor = __ctrl
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & vbCrLf & "<html>" & vbCrLf))
-        Dim head As HtmlHead = __BuildControl__control2()
+        Dim head As HtmlHead = __BuildControlHead()
         parser.AddParsedSubObject(head)
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & "<body>" & vbCrLf))
         Dim form As HtmlForm = __BuildControlform1()
