@@ -35,6 +35,10 @@ Public Class Status
         "<tr><td class=""LeftColumn"">Provider:</td><td>{1}</td></tr>" &
         "<tr><td class=""LeftColumn"">Connection String:</td><td>{2}</td></tr></table>"
 
+    ''' <summary>The data sources that machine.config adds to web.config's, read once.</summary>
+    Private Shared ReadOnly MachineSources As ConnectionStringSettingsCollection =
+        ConfigurationManager.OpenMachineConfiguration().ConnectionStrings.ConnectionStrings
+
     ''' <summary>
     ''' Fills the page from web.config and the licence on every request. A client whose address is
     ''' not in AllowedStatusHosts gets 403 and no status.
@@ -75,9 +79,8 @@ Public Class Status
         lblSmtpAuth.Text = If(String.IsNullOrEmpty(smtp.Network.UserName), "No", "Yes")
 
         ' Only the data sources of web.config: machine.config adds its own to the same list.
-        Dim machineSources = ConfigurationManager.OpenMachineConfiguration().ConnectionStrings.ConnectionStrings
         For Each source As ConnectionStringSettings In WebConfigurationManager.ConnectionStrings
-            If machineSources(source.Name) Is Nothing Then
+            If MachineSources(source.Name) Is Nothing Then
                 pnlDataSourceTables.Controls.Add(New LiteralControl(String.Format(DataSourceTable,
                     HttpUtility.HtmlEncode(source.Name), HttpUtility.HtmlEncode(source.ProviderName),
                     HttpUtility.HtmlEncode(source.ConnectionString))))
